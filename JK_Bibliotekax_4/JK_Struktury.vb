@@ -13,7 +13,6 @@ Public Module JK_Struktury
                 ComboBox
             End Enum
             Public Nazwa As String
-            Public Opis As String
             Public Typ As MyApp_Par_Dodatkowe_Enum_Typ_Elementow
             Public Elementy() As String
         End Class
@@ -26,7 +25,7 @@ Public Module JK_Struktury
                           Optional ByVal _Typ As Par_Dodatkowy.MyApp_Par_Dodatkowe_Enum_Typ_Elementow = Par_Dodatkowy.MyApp_Par_Dodatkowe_Enum_Typ_Elementow.TextBox,
                           Optional ByVal _Elementy() As String = Nothing)
             Lista.RemoveAll(Function(p) p.Nazwa = _Nazwa)
-            Lista.Add(New Par_Dodatkowy With {.Nazwa = _Nazwa, .Opis = _Opis, .Typ = _Typ, .Elementy = _Elementy})
+            Lista.Add(New Par_Dodatkowy With {.Nazwa = _Nazwa, .Typ = _Typ, .Elementy = _Elementy})
             If Not Rejestr_Czy_jest(_Nazwa, False) Then Rejestr_Zapisz(_Nazwa, _Domyslna, False)
         End Sub
     End Class

@@ -6,7 +6,7 @@ Imports System.Configuration
 Public Module Module_JK_Tabele
     Public _Wspolpraca_Z_Optima As Boolean
     Public _Sprawdzac_Wersje As Boolean
-    Public _Connection As DbConnection
+    Private _Connection As DbConnection
     '------------------------------------------------------------------
     ''' <summary>
     ''' Opens the company database; the form's Tag is True when it opened, else the user is told
