@@ -90,77 +90,83 @@ Public Class Form1
         Timer1.Enabled = False
         Label_kolejne.Visible = False
         Application.DoEvents()
-        Dim _dir As String
-        _dir = JK_LastChar(Rejestr_Odczytaj("Katalog na dysku", False).ToString.Trim, "\")
-        LOG_Zapisz_do_LOGu(Format(Now, "yyyy-MM-dd HH:mm:ss") & " ; Generowanie pliku(ów) XML...", "", "Ścieżka do plików LOG")
-        _czy_CData = (Rejestr_Odczytaj("Wysyłaj tekst w otoczeniu '<![CDATA[...]]> <Tak/Nie>", False).ToString.Trim.ToUpper = "TAK")
-        If Not _czy_CData Then
-            _czy_CDataP = ""
-            _czy_CDataK = ""
-        End If
-        Dim EksportTrnID As Integer = -1
-        Dim _KodDostawcy As String = Rejestr_Odczytaj("Kod dostawcy", False).ToString.Trim
-        Dim _KodOdbiorcy As String = Rejestr_Odczytaj("Kod odbiorcy", False).ToString.Trim
-        Dim _TypOperacji As String = "D" ' D = Kasowanie; I = zmiana/dodanie
-        Dim _KodAtrybutu As String = Rejestr_Odczytaj("Kod atrybutu dokumentu zawierającego informację o wysyłce", False).ToString.Trim
-        Dim Tabela_AtrID As DataTable = Tabela_Select("DeA_DeAId", "cdn.DefAtrybuty", "DeA_Kod = '" & _KodAtrybutu.Replace("'", "''") & "'", "", False, 0)
-        Dim _AtrID As Integer
-        Dim _Filtr As String
-        Dim Tabela_TrnId As DataTable
-        ' Without the sent attribute definition, unsent invoices cannot be told apart, so nothing
-        ' is exported.
-        If Tabela_AtrID.Rows.Count > 0 Then
-            _AtrID = Tabela_AtrID.Rows(0).Item("DeA_DeAId")
-            _Filtr = Rejestr_Odczytaj("Filtr SQL dokumentów", False).ToString.Trim
-            ' The user's filter is wrapped in parentheses so an OR inside it cannot escape the NOT
-            ' EXISTS condition.
-            Tabela_TrnId = Tabela_Select("*", "cdn.tranag", "( " & _Filtr & " ) and " & "( (NOT EXISTS (SELECT DAt_DAtId FROM CDN.DokAtrybuty AS DokAtrybuty_1 WHERE (DAt_DeAId = " & _AtrID & ") AND (DAt_TrNId = trn_TrNId))) )", "", False, 0)
-            If Tabela_TrnId.Rows.Count > 0 Then
-                For Each row As DataRow In Tabela_TrnId.Rows
-                    TSL_Status.Text = "Eksportuję " & row("Trn_NumerPelny")
-                    Dim Plik_XML As String = Przygotuj_Plik_XML2Evbefen(row("Trn_TrnID"), _KodDostawcy, _KodOdbiorcy, _TypOperacji)
-                    If Plik_XML.Trim <> "Brak dokumentu TrnID = " Then
-                        Dim _file_utf As New System.Text.UTF8Encoding(False)
-                        ' Slashes would act as folder separators, so they become underscores, and
-                        ' a timestamp is appended. For example, FA/12/2021 becomes FA_12_2021_
-                        ' followed by the timestamp and .xml. Files for the same number only
-                        ' collide within the same second. The encoding object writes no byte order
-                        ' mark.
-                        Dim _plik As New System.IO.StreamWriter(_dir & row("Trn_NumerPelny").ToString.Replace("/", "_") & "_" & Format(Now, "yyyy-MM-dd_HH.mm.ss") & ".xml", False, _file_utf)
-                        _plik.Write(Plik_XML)
-                        _plik.Flush()
-                        _plik.Close()
-                        ' The stamp is written only after the file is closed. If writing the file
-                        ' throws, the invoice stays unstamped and is picked up again on the next
-                        ' run. The update goes first; only when it does not return 1 is a new
-                        ' attribute row inserted.
-                        If Not Tabela_WykonajPolecenie("update cdn.dokatrybuty set DAt_WartoscTxt = '" & Format(Now, "yyyy-MM-dd HH:mm:ss") & "' where DAt_TrNId = " & row("trn_trnid") & " and DAt_Kod = '" & _KodAtrybutu.Replace("'", "''") & "' ", False, 0) = 1 Then
-                            Tabela_WykonajPolecenie("INSERT INTO CDN.DokAtrybuty (DAt_Kod, DAt_DeAId, DAt_WartoscTxt, DAt_TrNId) VALUES ('" & _KodAtrybutu.Replace("'", "''") & "'," & _AtrID & ",'" & Format(Now, "yyyy-MM-dd HH:mm:ss") & "'," & row("trn_trnid") & ")", False, 0)
-                        End If
-                    End If
-                Next
-                NotifyIcon1.ShowBalloonTip(1500, Text, "Zakończono eksport danych.", ToolTipIcon.Info)
-                LOG_Zapisz_do_LOGu(Format(Now, "yyyy-MM-dd HH:mm:ss") & " ; Zakończono eksport danych.", "", "Ścieżka do plików LOG")
+        Try
+            Dim _dir As String
+            _dir = JK_LastChar(Rejestr_Odczytaj("Katalog na dysku", False).ToString.Trim, "\")
+            LOG_Zapisz_do_LOGu(Format(Now, "yyyy-MM-dd HH:mm:ss") & " ; Generowanie pliku(ów) XML...", "", "Ścieżka do plików LOG")
+            _czy_CData = (Rejestr_Odczytaj("Wysyłaj tekst w otoczeniu '<![CDATA[...]]> <Tak/Nie>", False).ToString.Trim.ToUpper = "TAK")
+            If Not _czy_CData Then
+                _czy_CDataP = ""
+                _czy_CDataK = ""
             Else
-                NotifyIcon1.ShowBalloonTip(1500, Text, "Zakończono eksport danych." & vbCrLf & vbCrLf & "Brak danych do eksportu.", ToolTipIcon.Info)
-                LOG_Zapisz_do_LOGu(Format(Now, "yyyy-MM-dd HH:mm:ss") & " ; Zakończono eksport danych." & "Brak danych do eksportu.", "", "Ścieżka do plików LOG")
-
+                _czy_CDataP = "<![CDATA["
+                _czy_CDataK = "]]>"
             End If
-        Else
-            NotifyIcon1.ShowBalloonTip(1500, Text, "Błąd! Brak atrybutu dokumentu: " & _KodAtrybutu, ToolTipIcon.Error)
-            LOG_Zapisz_do_LOGu(Format(Now, "yyyy-MM-dd HH:mm:ss") & " ; Błąd! Brak atrybutu dokumentu: " & _KodAtrybutu, "", "Ścieżka do plików LOG")
-        End If
-        ' The timer restarts only in automatic mode, and the countdown is reset to the full
-        ' interval.
-        Timer1.Enabled = CheckBox_Automat.Checked
-        If CheckBox_Automat.Checked Then
-            __czas = NumericUpDown1.Value
-            Label_kolejne.Text = "Kojejny eksport za " & __czas & " min."
-            Label_kolejne.Visible = True
-        End If
-        TS_ProgressBar.Visible = False
-        TSL_Status.Visible = True
-        TSL_Status.Text = "Oczekiwanie na eksport..."
+            Dim EksportTrnID As Integer = -1
+            Dim _KodDostawcy As String = Rejestr_Odczytaj("Kod dostawcy", False).ToString.Trim
+            Dim _KodOdbiorcy As String = Rejestr_Odczytaj("Kod odbiorcy", False).ToString.Trim
+            Dim _TypOperacji As String = "I" ' D = Kasowanie; I = zmiana/dodanie
+            Dim _KodAtrybutu As String = Rejestr_Odczytaj("Kod atrybutu dokumentu zawierającego informację o wysyłce", False).ToString.Trim
+            Dim Tabela_AtrID As DataTable = Tabela_Select("DeA_DeAId", "cdn.DefAtrybuty", "DeA_Kod = '" & _KodAtrybutu.Replace("'", "''") & "'", "", False, 0)
+            Dim _AtrID As Integer
+            Dim _Filtr As String
+            Dim Tabela_TrnId As DataTable
+            ' Without the sent attribute definition, unsent invoices cannot be told apart, so nothing
+            ' is exported.
+            If Tabela_AtrID.Rows.Count > 0 Then
+                _AtrID = Tabela_AtrID.Rows(0).Item("DeA_DeAId")
+                _Filtr = Rejestr_Odczytaj("Filtr SQL dokumentów", False).ToString.Trim
+                ' The user's filter is wrapped in parentheses so an OR inside it cannot escape the NOT
+                ' EXISTS condition.
+                Tabela_TrnId = Tabela_Select("*", "cdn.tranag", "( " & _Filtr & " ) and " & "( (NOT EXISTS (SELECT DAt_DAtId FROM CDN.DokAtrybuty AS DokAtrybuty_1 WHERE (DAt_DeAId = " & _AtrID & ") AND (DAt_TrNId = trn_TrNId))) )", "", False, 0)
+                If Tabela_TrnId.Rows.Count > 0 Then
+                    For Each row As DataRow In Tabela_TrnId.Rows
+                        TSL_Status.Text = "Eksportuję " & row("Trn_NumerPelny")
+                        Dim Plik_XML As String = Przygotuj_Plik_XML2Evbefen(row("Trn_TrnID"), _KodDostawcy, _KodOdbiorcy, _TypOperacji)
+                        If Not Plik_XML.Trim.StartsWith("Brak dokumentu TrnID = ") Then
+                            Dim _file_utf As New System.Text.UTF8Encoding(False)
+                            ' Slashes would act as folder separators, so they become underscores, and
+                            ' a timestamp is appended. For example, FA/12/2021 becomes FA_12_2021_
+                            ' followed by the timestamp and .xml. Files for the same number only
+                            ' collide within the same second. The encoding object writes no byte order
+                            ' mark.
+                            Using _plik As New System.IO.StreamWriter(_dir & row("Trn_NumerPelny").ToString.Replace("/", "_") & "_" & Format(Now, "yyyy-MM-dd_HH.mm.ss") & ".xml", False, _file_utf)
+                                _plik.Write(Plik_XML)
+                                _plik.Flush()
+                            End Using
+                            ' The stamp is written only after the file is closed. If writing the file
+                            ' throws, the invoice stays unstamped and is picked up again on the next
+                            ' run. The update goes first; only when it does not return 1 is a new
+                            ' attribute row inserted.
+                            If Not Tabela_WykonajPolecenie("update cdn.dokatrybuty set DAt_WartoscTxt = '" & Format(Now, "yyyy-MM-dd HH:mm:ss") & "' where DAt_TrNId = " & row("trn_trnid") & " and DAt_Kod = '" & _KodAtrybutu.Replace("'", "''") & "' ", False, 0) = 1 Then
+                                Tabela_WykonajPolecenie("INSERT INTO CDN.DokAtrybuty (DAt_Kod, DAt_DeAId, DAt_WartoscTxt, DAt_TrNId) VALUES ('" & _KodAtrybutu.Replace("'", "''") & "'," & _AtrID & ",'" & Format(Now, "yyyy-MM-dd HH:mm:ss") & "'," & row("trn_trnid") & ")", False, 0)
+                            End If
+                        End If
+                    Next
+                    NotifyIcon1.ShowBalloonTip(1500, Text, "Zakończono eksport danych.", ToolTipIcon.Info)
+                    LOG_Zapisz_do_LOGu(Format(Now, "yyyy-MM-dd HH:mm:ss") & " ; Zakończono eksport danych.", "", "Ścieżka do plików LOG")
+                Else
+                    NotifyIcon1.ShowBalloonTip(1500, Text, "Zakończono eksport danych." & vbCrLf & vbCrLf & "Brak danych do eksportu.", ToolTipIcon.Info)
+                    LOG_Zapisz_do_LOGu(Format(Now, "yyyy-MM-dd HH:mm:ss") & " ; Zakończono eksport danych." & "Brak danych do eksportu.", "", "Ścieżka do plików LOG")
+
+                End If
+            Else
+                NotifyIcon1.ShowBalloonTip(1500, Text, "Błąd! Brak atrybutu dokumentu: " & _KodAtrybutu, ToolTipIcon.Error)
+                LOG_Zapisz_do_LOGu(Format(Now, "yyyy-MM-dd HH:mm:ss") & " ; Błąd! Brak atrybutu dokumentu: " & _KodAtrybutu, "", "Ścieżka do plików LOG")
+            End If
+        Finally
+            ' Also after a pass that throws, the timer restarts only in automatic mode, and the
+            ' countdown is reset to the full interval.
+            Timer1.Enabled = CheckBox_Automat.Checked
+            If CheckBox_Automat.Checked Then
+                __czas = NumericUpDown1.Value
+                Label_kolejne.Text = "Kojejny eksport za " & __czas & " min."
+                Label_kolejne.Visible = True
+            End If
+            TS_ProgressBar.Visible = False
+            TSL_Status.Visible = True
+            TSL_Status.Text = "Oczekiwanie na eksport..."
+        End Try
     End Sub
     '-------------------------------------------------------------------
     Private Sub Timer1_Tick(sender As Object, e As EventArgs) Handles Timer1.Tick
@@ -213,11 +219,11 @@ Public Class Form1
             Parametry_traElem = Tabela_Select("*", "cdn.traelem", " Tre_TrnID = " & _TrnID, "", False, 0)
             Dim Paczka As String = ""
             'Naglowek XML 
-            Paczka &= "<?xml version=" & Chr(34) & "1.0" & Chr(34) & " encoding=" & Chr(34) & "WINDOWS-1250" & Chr(34) & "?>" & Chr(13)
+            Paczka &= "<?xml version=" & Chr(34) & "1.0" & Chr(34) & " encoding=" & Chr(34) & "UTF-8" & Chr(34) & "?>" & Chr(13)
             Paczka &= "<DOKUMENT>" & Chr(13)
             Paczka &= "<NAGLOWEK>" & Chr(13)
             '-Naglowek-
-            Paczka &= "<NR_DOKUMENTU>" & _czy_CDataP & "" & IIf(Module_JK_Licencja._Czy_Wersja_Demo, "DEMO! ", "") & Parametry_TranAG.Rows(0).Item("Trn_NumerPelny") & "" & _czy_CDataK & "</NR_DOKUMENTU>" & Chr(13)
+            Paczka &= "<NR_DOKUMENTU>" & _czy_CDataP & "" & IIf(Module_JK_Licencja._Czy_Wersja_Demo, "DEMO! ", "") & Tekst_XML(Parametry_TranAG.Rows(0).Item("Trn_NumerPelny")) & "" & _czy_CDataK & "</NR_DOKUMENTU>" & Chr(13)
             Paczka &= "<DATA_DOKUMENTU>" & Format(Parametry_TranAG.Rows(0).Item("Trn_DataDok"), "yyyy.MM.dd") & "</DATA_DOKUMENTU>" & Chr(13)
             Dim Tabela_KnA_KodOdbiorcy As DataTable
             Tabela_KnA_KodOdbiorcy = Tabela_Select("top(1) KnA_WartoscTxt",
@@ -225,7 +231,7 @@ Public Class Form1
                                                    "(CDN.DefAtrybuty.DeA_Kod = '" & _KodDostawcy.Replace("'", "''") & "') AND (CDN.KntAtrybuty.KnA_PodmiotId = " & Parametry_TranAG.Rows(0).Item("Trn_PodID") & ")", "", False, 0)
             ' If the contractor has no attribute with this code, "0" is sent in its place.
             If Tabela_KnA_KodOdbiorcy.Rows.Count > 0 Then
-                Paczka &= "<KOD_DOSTAWCY>" & _czy_CDataP & "" & Tabela_KnA_KodOdbiorcy.Rows(0).Item("KnA_WartoscTxt") & "" & _czy_CDataK & "</KOD_DOSTAWCY>" & Chr(13)
+                Paczka &= "<KOD_DOSTAWCY>" & _czy_CDataP & "" & Tekst_XML(Tabela_KnA_KodOdbiorcy.Rows(0).Item("KnA_WartoscTxt")) & "" & _czy_CDataK & "</KOD_DOSTAWCY>" & Chr(13)
             Else
                 Paczka &= "<KOD_DOSTAWCY>" & _czy_CDataP & "0" & _czy_CDataK & "</KOD_DOSTAWCY>" & Chr(13)
             End If
@@ -234,7 +240,7 @@ Public Class Form1
                                                    "CDN.KntAtrybuty INNER JOIN CDN.DefAtrybuty ON CDN.KntAtrybuty.KnA_DeAId = CDN.DefAtrybuty.DeA_DeAId",
                                                    "(CDN.DefAtrybuty.DeA_Kod = '" & _KodOdbiorcy.Replace("'", "''") & "') AND (CDN.KntAtrybuty.KnA_PodmiotId = " & Parametry_TranAG.Rows(0).Item("Trn_PodID") & ")", "", False, 0)
             If Tabela_KnA_KodDostawcy.Rows.Count > 0 Then
-                Paczka &= "<KOD_ODBIORCY>" & _czy_CDataP & "" & Tabela_KnA_KodDostawcy.Rows(0).Item("KnA_WartoscTxt") & "" & _czy_CDataK & "</KOD_ODBIORCY>" & Chr(13)
+                Paczka &= "<KOD_ODBIORCY>" & _czy_CDataP & "" & Tekst_XML(Tabela_KnA_KodDostawcy.Rows(0).Item("KnA_WartoscTxt")) & "" & _czy_CDataK & "</KOD_ODBIORCY>" & Chr(13)
             Else
                 Paczka &= "<KOD_ODBIORCY>" & _czy_CDataP & "0" & _czy_CDataK & "</KOD_ODBIORCY>" & Chr(13)
             End If
@@ -253,12 +259,12 @@ Public Class Form1
                 ' Every position carries the same operation code that Eksport passed in.
                 Paczka &= "<OPERACJA>" & _TypOperacji & "</OPERACJA>" & Chr(13)
                 Paczka &= "<LP>" & pozycja("tre_LP") & "</LP>" & Chr(13)
-                Paczka &= "<NAZWA>" & _czy_CDataP & "" & IIf(Module_JK_Licencja._Czy_Wersja_Demo, "DEMO! ", "") & pozycja("tre_twrnazwa") & "" & _czy_CDataK & "</NAZWA>" & Chr(13)
-                Paczka &= "<KOD_KRESKOWY>" & _czy_CDataP & "" & IIf(Module_JK_Licencja._Czy_Wersja_Demo, "DEMO! ", "") & pozycja("tre_twrean") & "" & _czy_CDataK & "</KOD_KRESKOWY>" & Chr(13)
+                Paczka &= "<NAZWA>" & _czy_CDataP & "" & IIf(Module_JK_Licencja._Czy_Wersja_Demo, "DEMO! ", "") & Tekst_XML(pozycja("tre_twrnazwa")) & "" & _czy_CDataK & "</NAZWA>" & Chr(13)
+                Paczka &= "<KOD_KRESKOWY>" & _czy_CDataP & "" & IIf(Module_JK_Licencja._Czy_Wersja_Demo, "DEMO! ", "") & Tekst_XML(pozycja("tre_twrean")) & "" & _czy_CDataK & "</KOD_KRESKOWY>" & Chr(13)
                 Paczka &= "<CENA_NET>" & pozycja("TrE_CenaW").ToString.Replace(",", ".") & "</CENA_NET>" & Chr(13)
                 Paczka &= "<PROC_RABAT>0</PROC_RABAT>" & Chr(13)
                 Paczka &= "<PROC_VAT>" & pozycja("TrE_Stawka").ToString.Replace(",", ".") & "</PROC_VAT>" & Chr(13)
-                Paczka &= "<PKWiU>" & _czy_CDataP & "" & pozycja("TrE_TwrSWW") & "" & _czy_CDataK & "</PKWiU>" & Chr(13)
+                Paczka &= "<PKWiU>" & _czy_CDataP & "" & Tekst_XML(pozycja("TrE_TwrSWW")) & "" & _czy_CDataK & "</PKWiU>" & Chr(13)
                 ' The format rounds the quantity to a whole number with at least one digit. For
                 ' example, 2.5 becomes 3 and 0.4 becomes 0.
                 Paczka &= "<ILOSC>" & IIf(_Ilosci_Calkowite, Format(pozycja("TrE_IloscJM"), "########0"), pozycja("TrE_IloscJM")) & "</ILOSC>" & Chr(13)
@@ -272,6 +278,11 @@ Public Class Form1
         Else
             Return "Brak dokumentu TrnID = " & _TrnID
         End If
+    End Function
+    '-------------------------------------------------------------------
+    Private Function Tekst_XML(ByVal _Tekst As Object) As String
+        ' Database text goes as it is inside CDATA; without it, &, < and > become entities.
+        Return IIf(_czy_CData, _Tekst & "", (_Tekst & "").Replace("&", "&amp;").Replace("<", "&lt;").Replace(">", "&gt;"))
     End Function
     '-------------------------------------------------------------------
 

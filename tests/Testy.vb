@@ -19,7 +19,7 @@ Public Class Testy
         INSERT INTO cdn.TraNag VALUES (1,'FA/1/2021','2021-03-05',0,1,1,150.5),(2,'FA/2/2021','2021-03-06',0,1,2,40),
             (3,'FA/3/2021','2021-03-07',0,1,1,10),(4,'FA/4/2021','2021-03-08',1,1,1,10);
         INSERT INTO cdn.TraElem VALUES (1,1,1,'Mleko','5900000000011',2.5,23,'10.51',2.5),(2,1,2,'Chleb','5900000000028',10,8,'10.71',4),
-            (3,2,1,'Ser','5900000000035',15,5,'10.51',1),(4,2,2,'Masło','5900000000042',5,5,'10.51',5);
+            (3,2,1,'Ser & <Gouda>','5900000000035',15,5,'10.51',1),(4,2,2,'Masło','5900000000042',5,5,'10.51',5);
         INSERT INTO cdn.DokAtrybuty VALUES (1,'WYSLANO',1,'2021-03-07 10:00:00',3);"
 
     Public Sub New()
@@ -80,7 +80,7 @@ Public Class Testy
             Assert.Equal(2, _pliki.Length)
             Assert.Matches("FA_1_2021_\d{4}-\d\d-\d\d_\d\d\.\d\d\.\d\d\.xml$", _pliki(0))
             Assert.Matches("FA_2_2021_", _pliki(1))
-            Assert.Equal("<?xml version=""1.0"" encoding=""WINDOWS-1250""?>
+            Assert.Equal("<?xml version=""1.0"" encoding=""UTF-8""?>
 <DOKUMENT>
 <NAGLOWEK>
 <NR_DOKUMENTU>DEMO! FA/1/2021</NR_DOKUMENTU>
@@ -93,7 +93,7 @@ Public Class Testy
 </NAGLOWEK>
 <POZYCJE>
 <POZYCJA>
-<OPERACJA>D</OPERACJA>
+<OPERACJA>I</OPERACJA>
 <LP>1</LP>
 <NAZWA>DEMO! Mleko</NAZWA>
 <KOD_KRESKOWY>DEMO! 5900000000011</KOD_KRESKOWY>
@@ -104,7 +104,7 @@ Public Class Testy
 <ILOSC>3</ILOSC>
 </POZYCJA>
 <POZYCJA>
-<OPERACJA>D</OPERACJA>
+<OPERACJA>I</OPERACJA>
 <LP>2</LP>
 <NAZWA>DEMO! Chleb</NAZWA>
 <KOD_KRESKOWY>DEMO! 5900000000028</KOD_KRESKOWY>
@@ -120,6 +120,8 @@ Public Class Testy
             Dim _drugi As String = File.ReadAllText(_pliki(1))
             Assert.Contains("<KOD_DOSTAWCY>0</KOD_DOSTAWCY>" & vbCr & "<KOD_ODBIORCY>0</KOD_ODBIORCY>", _drugi)
             Assert.Contains("<NAZWA>DEMO! Masło</NAZWA>", _drugi)
+            ' An XML reader decodes the file by its header and reads the names back unchanged.
+            Assert.Equal({"DEMO! Ser & <Gouda>", "DEMO! Masło"}, System.Xml.Linq.XDocument.Load(_pliki(1)).Descendants("NAZWA").Select(Function(n) n.Value))
             Dim _stemple As DataTable = Tabela_Select("DAt_TrNId, DAt_DeAId", "cdn.DokAtrybuty", "DAt_Kod = 'WYSLANO'", "DAt_TrNId", False, 0)
             Assert.Equal({1L, 2L, 3L}, _stemple.Rows.Cast(Of DataRow).Select(Function(r) CLng(r(0))))
             f.Eksport()
