@@ -225,22 +225,22 @@ Public Class Form1
             '-Naglowek-
             Paczka &= "<NR_DOKUMENTU>" & _czy_CDataP & "" & IIf(Module_JK_Licencja._Czy_Wersja_Demo, "DEMO! ", "") & Tekst_XML(Parametry_TranAG.Rows(0).Item("Trn_NumerPelny")) & "" & _czy_CDataK & "</NR_DOKUMENTU>" & Chr(13)
             Paczka &= "<DATA_DOKUMENTU>" & Format(Parametry_TranAG.Rows(0).Item("Trn_DataDok"), "yyyy.MM.dd") & "</DATA_DOKUMENTU>" & Chr(13)
-            Dim Tabela_KnA_KodOdbiorcy As DataTable
-            Tabela_KnA_KodOdbiorcy = Tabela_Select("top(1) KnA_WartoscTxt",
-                                                   "CDN.KntAtrybuty INNER JOIN CDN.DefAtrybuty ON CDN.KntAtrybuty.KnA_DeAId = CDN.DefAtrybuty.DeA_DeAId",
-                                                   "(CDN.DefAtrybuty.DeA_Kod = '" & _KodDostawcy.Replace("'", "''") & "') AND (CDN.KntAtrybuty.KnA_PodmiotId = " & Parametry_TranAG.Rows(0).Item("Trn_PodID") & ")", "", False, 0)
-            ' If the contractor has no attribute with this code, "0" is sent in its place.
-            If Tabela_KnA_KodOdbiorcy.Rows.Count > 0 Then
-                Paczka &= "<KOD_DOSTAWCY>" & _czy_CDataP & "" & Tekst_XML(Tabela_KnA_KodOdbiorcy.Rows(0).Item("KnA_WartoscTxt")) & "" & _czy_CDataK & "</KOD_DOSTAWCY>" & Chr(13)
-            Else
-                Paczka &= "<KOD_DOSTAWCY>" & _czy_CDataP & "0" & _czy_CDataK & "</KOD_DOSTAWCY>" & Chr(13)
-            End If
             Dim Tabela_KnA_KodDostawcy As DataTable
             Tabela_KnA_KodDostawcy = Tabela_Select("top(1) KnA_WartoscTxt",
                                                    "CDN.KntAtrybuty INNER JOIN CDN.DefAtrybuty ON CDN.KntAtrybuty.KnA_DeAId = CDN.DefAtrybuty.DeA_DeAId",
-                                                   "(CDN.DefAtrybuty.DeA_Kod = '" & _KodOdbiorcy.Replace("'", "''") & "') AND (CDN.KntAtrybuty.KnA_PodmiotId = " & Parametry_TranAG.Rows(0).Item("Trn_PodID") & ")", "", False, 0)
+                                                   "(CDN.DefAtrybuty.DeA_Kod = '" & _KodDostawcy.Replace("'", "''") & "') AND (CDN.KntAtrybuty.KnA_PodmiotId = " & Parametry_TranAG.Rows(0).Item("Trn_PodID") & ")", "", False, 0)
+            ' If the contractor has no attribute with this code, "0" is sent in its place.
             If Tabela_KnA_KodDostawcy.Rows.Count > 0 Then
-                Paczka &= "<KOD_ODBIORCY>" & _czy_CDataP & "" & Tekst_XML(Tabela_KnA_KodDostawcy.Rows(0).Item("KnA_WartoscTxt")) & "" & _czy_CDataK & "</KOD_ODBIORCY>" & Chr(13)
+                Paczka &= "<KOD_DOSTAWCY>" & _czy_CDataP & "" & Tekst_XML(Tabela_KnA_KodDostawcy.Rows(0).Item("KnA_WartoscTxt")) & "" & _czy_CDataK & "</KOD_DOSTAWCY>" & Chr(13)
+            Else
+                Paczka &= "<KOD_DOSTAWCY>" & _czy_CDataP & "0" & _czy_CDataK & "</KOD_DOSTAWCY>" & Chr(13)
+            End If
+            Dim Tabela_KnA_KodOdbiorcy As DataTable
+            Tabela_KnA_KodOdbiorcy = Tabela_Select("top(1) KnA_WartoscTxt",
+                                                   "CDN.KntAtrybuty INNER JOIN CDN.DefAtrybuty ON CDN.KntAtrybuty.KnA_DeAId = CDN.DefAtrybuty.DeA_DeAId",
+                                                   "(CDN.DefAtrybuty.DeA_Kod = '" & _KodOdbiorcy.Replace("'", "''") & "') AND (CDN.KntAtrybuty.KnA_PodmiotId = " & Parametry_TranAG.Rows(0).Item("Trn_PodID") & ")", "", False, 0)
+            If Tabela_KnA_KodOdbiorcy.Rows.Count > 0 Then
+                Paczka &= "<KOD_ODBIORCY>" & _czy_CDataP & "" & Tekst_XML(Tabela_KnA_KodOdbiorcy.Rows(0).Item("KnA_WartoscTxt")) & "" & _czy_CDataK & "</KOD_ODBIORCY>" & Chr(13)
             Else
                 Paczka &= "<KOD_ODBIORCY>" & _czy_CDataP & "0" & _czy_CDataK & "</KOD_ODBIORCY>" & Chr(13)
             End If
