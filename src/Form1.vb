@@ -54,7 +54,7 @@ Public Class Form1
         Label_kolejne.Visible = True
     End Sub
     '------------------------------------------------------------------
-    Private Sub Form_Export_OPT1_Load(sender As Object, e As EventArgs) Handles Me.Load
+    Private Sub Form1_Load(sender As Object, e As EventArgs) Handles Me.Load
         SS_Dolny.Visible = True
         SS_Gorny.Visible = True
         _Czy_Wersja_Demo = _Czy_Wersja_Demo
