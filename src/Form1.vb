@@ -102,7 +102,6 @@ Public Class Form1
                 _czy_CDataP = "<![CDATA["
                 _czy_CDataK = "]]>"
             End If
-            Dim EksportTrnID As Integer = -1
             Dim _KodDostawcy As String = Rejestr_Odczytaj("Kod dostawcy", False).ToString.Trim
             Dim _KodOdbiorcy As String = Rejestr_Odczytaj("Kod odbiorcy", False).ToString.Trim
             Dim _TypOperacji As String = "I" ' D = Kasowanie; I = zmiana/dodanie
